@@ -6,6 +6,7 @@ Imports Telerik.Web.UI
 Namespace ASP
     Public Class logins_safenetad_aspx
         Inherits Global.logins_safenetad
+        Implements System.Web.SessionState.IRequiresSessionState
 
         Private Shared initialized As Boolean
         Private Shared stringResource As Object
@@ -574,7 +575,7 @@ Namespace ASP
             Me.SetStringResourcePointer(stringResource, 0)
             BuildControlTree(Me)
             AddWrappedFileDependencies(fileDependencies)
-            Me.ValidateRequestMode = System.Web.UI.ValidateRequestMode.Disabled
+            ' Request validation is off for this page (ValidateRequestMode.Disabled): Mono lacks that member, and web.config's requestValidationMode 2.0 leaves it off
         End Sub
 
         Public Overrides Function GetTypeHashCode() As Integer
