@@ -9,10 +9,31 @@ Partial Class logins_safenetad
     Inherits System.Web.UI.Page
 
 
-    Shared m_state As String = String.Empty
-    Shared m_challenge As String = String.Empty
+    Property m_state As String
+        Get
+            Return Session("SafeNetState") & ""
+        End Get
+        Set(ByVal value As String)
+            Session("SafeNetState") = value
+        End Set
+    End Property
+    Property m_challenge As String
+        Get
+            Return Session("SafeNetChallenge") & ""
+        End Get
+        Set(ByVal value As String)
+            Session("SafeNetChallenge") = value
+        End Set
+    End Property
 
-    Public Shared Counter As Integer = 0
+    Public Property Counter As Integer
+        Get
+            Return CInt(ViewState("Counter"))
+        End Get
+        Set(ByVal value As Integer)
+            ViewState("Counter") = value
+        End Set
+    End Property
 
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -432,7 +453,7 @@ Partial Class logins_safenetad
         End If
 
         If FQDN.Contains("@") Then
-            FQDN = UPNPreCheck()
+            FQDN = Session("UserID") ' UpdateUserIDSessionVariable has run the pre-check
             If FQDN = "False" Then UPNPreCheckPassed = False
         End If
 
@@ -446,30 +467,29 @@ Partial Class logins_safenetad
             Dim sADLDAPPassword As String = ""
             Dim sADFQDN As String = ""
 
-            Dim connection As New OleDb.OleDbConnection(("Provider=SQLNCLI11;" + System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString))
-            connection.Open()
-            strSQL = "SELECT * FROM [ADDomains] WHERE (ADDomainNetBIOS = ?) ORDER BY DefaultDomain ASC"
-            Dim command As OleDb.OleDbCommand = New OleDb.OleDbCommand(strSQL, connection)
+            Using connection As New OleDb.OleDbConnection(("Provider=SQLNCLI11;" + System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString))
+                connection.Open()
+                strSQL = "SELECT * FROM [ADDomains] WHERE (ADDomainNetBIOS = ?) ORDER BY DefaultDomain ASC"
+                Using command As OleDb.OleDbCommand = New OleDb.OleDbCommand(strSQL, connection)
 
-            command.Parameters.AddWithValue("@ADDomainNetBIOS", Domain)
+                    command.Parameters.AddWithValue("@ADDomainNetBIOS", Domain)
 
-            Dim myReader As OleDb.OleDbDataReader
-            myReader = command.ExecuteReader()
-            If myReader.HasRows Then
-                Do While myReader.Read()
-                    ADDomainLDAP = myReader("ADDomainLDAP")
-                    DomainFQDN = myReader("FQDN")
+                    Using myReader As OleDb.OleDbDataReader = command.ExecuteReader()
+                        If myReader.HasRows Then
+                            Do While myReader.Read()
+                                ADDomainLDAP = myReader("ADDomainLDAP")
+                                DomainFQDN = myReader("FQDN")
 
-                    If myReader("LDAP").ToString = "False" Then
-                        LDAP = 2
-                        DomainFQDN = DomainFQDN + ":636"
-                    End If
+                                If myReader("LDAP").ToString = "False" Then
+                                    LDAP = 2
+                                    DomainFQDN = DomainFQDN + ":636"
+                                End If
 
-                Loop
-            End If
-            myReader.Dispose()
-            command.Dispose()
-            connection.Dispose()
+                            Loop
+                        End If
+                    End Using
+                End Using
+            End Using
 
             StartTickCount = System.Environment.TickCount
 
@@ -481,28 +501,29 @@ Partial Class logins_safenetad
 
                 Try
                     Dim NativeObject As Object = de.NativeObject
-                    Dim ds As DirectoryServices.DirectorySearcher = New DirectoryServices.DirectorySearcher(de)
-                    ds.Filter = ("(SAMAccountName=" + LDAPUsername.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29").Replace(Chr(0), "\00") + ")")
-                    ds.PropertiesToLoad.Add("cn")
-                    Dim results As DirectoryServices.SearchResult = ds.FindOne
+                    Using ds As DirectoryServices.DirectorySearcher = New DirectoryServices.DirectorySearcher(de)
+                        ds.Filter = ("(SAMAccountName=" + LDAPUsername.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29").Replace(Chr(0), "\00") + ")")
+                        ds.PropertiesToLoad.Add("cn")
+                        Dim results As DirectoryServices.SearchResult = ds.FindOne
 
-                    If results Is Nothing Then
-                        Session("Authenticated") = ""
-                        Session("HomePage_Records") = Nothing
-                        ADAuthenticated = False
-                        Message = "Login failed - please check AD user name and password"
-                        Authenticate.SendFailedLoginAttemptAlert(FQDN, "Manual AD and SafeNet Authentication")
-                        StatusLabel.Text = HttpUtility.HtmlEncode(Message)
-                        StatusLabel.ForeColor = Drawing.Color.Red
-                        Counter = 0
-                        Timer1.Enabled = True
-                        If Session("LoginFailureCount") >= Session("BruteForceAttempts") Then
-                            HttpContext.Current.Response.Redirect("/error/bruteforcelockout.aspx", True)
+                        If results Is Nothing Then
+                            Session("Authenticated") = ""
+                            Session("HomePage_Records") = Nothing
+                            ADAuthenticated = False
+                            Message = "Login failed - please check AD user name and password"
+                            Authenticate.SendFailedLoginAttemptAlert(FQDN, "Manual AD and SafeNet Authentication")
+                            StatusLabel.Text = HttpUtility.HtmlEncode(Message)
+                            StatusLabel.ForeColor = Drawing.Color.Red
+                            Counter = 0
+                            Timer1.Enabled = True
+                            If Session("LoginFailureCount") >= Session("BruteForceAttempts") Then
+                                HttpContext.Current.Response.Redirect("/error/bruteforcelockout.aspx", True)
+                            End If
+                        Else
+                            ADAuthenticated = True
+                            Session("UserID") = FQDN
                         End If
-                    Else
-                        ADAuthenticated = True
-                        Session("UserID") = FQDN
-                    End If
+                    End Using
 
                 Catch ex As Exception
                     Session("Authenticated") = ""
@@ -535,6 +556,8 @@ Partial Class logins_safenetad
                     StatusLabel.ForeColor = Drawing.Color.Red
                     Counter = 0
                     Timer1.Enabled = True
+                Finally
+                    de.Dispose()
                 End Try
 
             Else

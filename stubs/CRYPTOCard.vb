@@ -3,6 +3,7 @@
 '   server <ServiceURL|ServiceURL2> <status>         status 1: that server is up
 '   token <SafeNet username> <passcode> [answer]     answer: 1 (default) accepted, 3 new PIN,
 '                                                    5 next passcode, 6 new static password
+' Answer 5 hands back a state naming the user; a call that carries another user's state is refused.
 Imports System.IO
 Imports System.Linq
 
@@ -28,9 +29,12 @@ Namespace CRYPTOCard
 
         ''' <summary>1 when the passcode is the user's token (or the answer that token carries), else 0.</summary>
         Public Function Authenticate(userName As String, pin As String, staticPassword As String, passcode As String, ByRef challenge As String, ByRef state As String) As Integer
+            If state <> "" AndAlso Not String.Equals(state, userName, StringComparison.OrdinalIgnoreCase) Then Return 0
             Dim token = Lines("token").FirstOrDefault(Function(fields) String.Equals(fields(1), userName, StringComparison.OrdinalIgnoreCase) AndAlso fields(2) = passcode)
             If token Is Nothing Then Return 0
-            Return If(token.Length > 3, CInt(token(3)), 1)
+            Dim answer = If(token.Length > 3, CInt(token(3)), 1)
+            If answer = 5 Then state = userName
+            Return answer
         End Function
 
         Private Shared Function Lines(kind As String) As IEnumerable(Of String())

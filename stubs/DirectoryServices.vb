@@ -9,6 +9,7 @@ Imports System.Text.RegularExpressions
 Namespace DirectoryServices
 
     Public Class DirectoryEntry
+        Implements IDisposable
         Private ReadOnly UserName As String
         Private ReadOnly Password As String
         Friend ReadOnly Domain As String
@@ -39,9 +40,14 @@ Namespace DirectoryServices
         Friend Shared Function Same(first As String, second As String) As Boolean
             Return String.Equals(first, second, StringComparison.OrdinalIgnoreCase)
         End Function
+
+        ''' <summary>Nothing to release: the stand-in holds no connection.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class DirectorySearcher
+        Implements IDisposable
         Private ReadOnly SearchRoot As DirectoryEntry
 
         Public Sub New(searchRoot As DirectoryEntry)
@@ -59,6 +65,9 @@ Namespace DirectoryServices
             End If
             Return Nothing
         End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class SearchResult

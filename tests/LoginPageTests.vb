@@ -146,6 +146,7 @@ Public Class LoginPageTests
         Dim page = Open()
         Assert.Equal("Status: Authentication Failed. A new PIN needs to be allocated.", page.Post("LogonButton", "Password=Alice#Pass1", "Passcode=300000").Status)
         Assert.Equal("Status: Please re-authenticate using your next passcode.", page.Post("LogonButton", "Password=Alice#Pass1", "Passcode=500000").Status)
+        Assert.Equal("/", Open().Post("LogonButton", "UserID=1", "UserID$Input=bob", "Password=Bob#Pass1", "Username=bob", "Passcode=222222").Location)
         Assert.Equal("Status: Authentication Failed. A new static password is required.", page.Post("LogonButton", "Password=Alice#Pass1", "Passcode=600000").Status)
     End Sub
 
