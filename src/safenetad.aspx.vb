@@ -71,9 +71,9 @@ Partial Class logins_safenetad
                 HideDomains.Visible = False
                 Dim CookieDomain As String = ""
                 Dim LoginDomain As HttpCookie = Request.Cookies("PasswordstateLoginDomain")
-                If (Not (LoginDomain) Is Nothing) Then CookieDomain = LoginDomain.Values("ADDomainNetBIOS")
+                If Not LoginDomain Is Nothing Then CookieDomain = LoginDomain.Values("ADDomainNetBIOS")
 
-                If (Not (CookieDomain) Is Nothing) Then
+                If Not CookieDomain Is Nothing Then
                     QueryADDomains(CookieDomain)
                 Else
                     QueryADDomains("")
@@ -89,8 +89,8 @@ Partial Class logins_safenetad
 
             If Session("AutoPopManualUserID") = True Then
                 If Session("ShowDomainsLoginScreens") = True Then
-                    Dim sUserIDArry As String() = CStr(Session("UserID")).ToString.Split("\")
-                    UserID.Text = (sUserIDArry(1))
+                    Dim sUserIDArry As String() = CStr(Session("UserID")).Split("\")
+                    UserID.Text = sUserIDArry(1)
                 Else
                     UserID2.Text = Session("UserID")
                 End If
@@ -121,9 +121,7 @@ Partial Class logins_safenetad
 
     Sub QueryADDomains(ByVal CookieDomain As String)
         Dim CurrentCount As Integer = 0
-        Dim Page As String = ""
         Dim dt As New DataTable
-        Dim ADField As String = ""
         Dim DefaultIndex As Integer = 0
         Dim DefaultDomainFound As Boolean = False
 
@@ -132,10 +130,10 @@ Partial Class logins_safenetad
         If dt.Rows.Count > 0 Then
             For Each dr As DataRow In dt.Rows
 
-                Dim key As SearchContextItem = New SearchContextItem(dr("ADDomainNetBIOS").ToString + "\", dr("ADDomainNetBIOS").ToString)
-                UserID.SearchContext.Items.Add(key)
+                Dim DomainItem As SearchContextItem = New SearchContextItem(dr("ADDomainNetBIOS").ToString + "\", dr("ADDomainNetBIOS").ToString)
+                UserID.SearchContext.Items.Add(DomainItem)
 
-                If CookieDomain.ToString.ToLower = dr("ADDomainNetBIOS").ToString.ToLower Then
+                If CookieDomain.ToLower = dr("ADDomainNetBIOS").ToString.ToLower Then
                     DefaultIndex = CurrentCount
                     DefaultDomainFound = True
                 End If
@@ -146,8 +144,8 @@ Partial Class logins_safenetad
 
         dt.Dispose()
 
-        Dim key3 As SearchContextItem = New SearchContextItem("Local Login Account\", "")
-        UserID.SearchContext.Items.Add(key3)
+        Dim LocalLoginItem As SearchContextItem = New SearchContextItem("Local Login Account\", "")
+        UserID.SearchContext.Items.Add(LocalLoginItem)
 
         If CookieDomain <> "" Then
 
@@ -302,7 +300,7 @@ Partial Class logins_safenetad
                 Timer1.Enabled = True
 
                 Dim jScript = "hideLoadingImage();"
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "CloseWindow", jScript.ToString, True)
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "CloseWindow", jScript, True)
 
             Else
                 Good_server = True
@@ -418,7 +416,7 @@ Partial Class logins_safenetad
         Timer1.Enabled = True
 
         Dim jScript = "hideLoadingImage();"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "CloseWindow", jScript.ToString, True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "CloseWindow", jScript, True)
     End Sub
 
 
@@ -463,11 +461,7 @@ Partial Class logins_safenetad
             Dim LDAPUsername As String = InputArry(1)
             Domain = InputArry(0)
 
-            Dim sADLDAPUserName As String = ""
-            Dim sADLDAPPassword As String = ""
-            Dim sADFQDN As String = ""
-
-            Using connection As New OleDb.OleDbConnection(("Provider=SQLNCLI11;" + System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString))
+            Using connection As New OleDb.OleDbConnection("Provider=SQLNCLI11;" + System.Configuration.ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
                 connection.Open()
                 strSQL = "SELECT * FROM [ADDomains] WHERE (ADDomainNetBIOS = ?) ORDER BY DefaultDomain ASC"
                 Using command As OleDb.OleDbCommand = New OleDb.OleDbCommand(strSQL, connection)
@@ -502,7 +496,7 @@ Partial Class logins_safenetad
                 Try
                     Dim NativeObject As Object = de.NativeObject
                     Using ds As DirectoryServices.DirectorySearcher = New DirectoryServices.DirectorySearcher(de)
-                        ds.Filter = ("(SAMAccountName=" + LDAPUsername.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29").Replace(Chr(0), "\00") + ")")
+                        ds.Filter = "(SAMAccountName=" + LDAPUsername.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29").Replace(Chr(0), "\00") + ")"
                         ds.PropertiesToLoad.Add("cn")
                         Dim results As DirectoryServices.SearchResult = ds.FindOne
 
@@ -530,14 +524,13 @@ Partial Class logins_safenetad
                     Session("HomePage_Records") = Nothing
 
                     If CInt(Session("PauseADLoginError")) <> "0" Then
-                        Dim currentTickCountString = ""
                         Dim currentTickCount As Integer = System.Environment.TickCount
                         Dim ElapsedTicks As Double = ((currentTickCount - StartTickCount) / 1000)
                         Dim Time As TimeSpan = TimeSpan.FromSeconds(ElapsedTicks)
-                        Dim ElaspedTimeSeconds = CInt(Time.Seconds.ToString.PadLeft(2, "0"))
+                        Dim ElapsedTimeSeconds = Time.Seconds
 
-                        If ElaspedTimeSeconds < CInt(Session("PauseADLoginError")) Then
-                            Dim MillSeconds = (CInt(Session("PauseADLoginError")) - ElaspedTimeSeconds) * 1000
+                        If ElapsedTimeSeconds < CInt(Session("PauseADLoginError")) Then
+                            Dim MillSeconds = (CInt(Session("PauseADLoginError")) - ElapsedTimeSeconds) * 1000
                             Threading.Thread.Sleep(MillSeconds) ' pause to prevent time differences giving away the fact of a valid login name
                         End If
                     End If
@@ -545,9 +538,9 @@ Partial Class logins_safenetad
                     ADAuthenticated = False
                     Message = "Login failed - please check AD user name and password"
                     Authenticate.SendFailedLoginAttemptAlert(FQDN, "Manual AD and SafeNet Authentication")
-                    If ex.Message.ToString.ToLower.Contains("the user name or password is incorrect") Then
+                    If ex.Message.ToLower.Contains("the user name or password is incorrect") Then
                     Else
-                        Common.AddDebugInfoDataNoRedirect("General Error", "Failed to authenticate UserID of '" & FQDN & "'. Error = " & ex.Message.ToString, "Error")
+                        Common.AddDebugInfoDataNoRedirect("General Error", "Failed to authenticate UserID of '" & FQDN & "'. Error = " & ex.Message, "Error")
                     End If
                     If Session("LoginFailureCount") >= Session("BruteForceAttempts") Then
                         HttpContext.Current.Response.Redirect("/error/bruteforcelockout.aspx", True)
