@@ -10,7 +10,7 @@ Namespace ASP
 
         Private Shared initialized As Boolean
         Private Shared stringResource As Object
-        Private Shared fileDependencies As Object
+        Private Shared wrappedFileDependencies As Object
 
         Public Sub New()
             Me.AppRelativeVirtualPath = "~/logins/safenetad.aspx"
@@ -19,7 +19,7 @@ Namespace ASP
                 Dim dependencies(1) As String
                 dependencies(0) = "~/logins/safenetad.aspx"
                 dependencies(1) = "~/logins/safenetad.aspx.vb"
-                fileDependencies = Me.GetWrappedFileDependencies(dependencies)
+                wrappedFileDependencies = Me.GetWrappedFileDependencies(dependencies)
                 initialized = True
             End If
             Server.ScriptTimeout = 30000000
@@ -184,10 +184,8 @@ Namespace ASP
         End Function
 
         Private Sub BuildControlTimerUpdatedControls(updatedControls As AjaxUpdatedControlsCollection)
-            Dim statusUpdate As AjaxUpdatedControl = BuildControlTimerStatusUpdate()
-            updatedControls.Add(statusUpdate)
-            Dim loadingUpdate As AjaxUpdatedControl = BuildControlTimerLoadingUpdate()
-            updatedControls.Add(loadingUpdate)
+            updatedControls.Add(BuildControlTimerStatusUpdate())
+            updatedControls.Add(BuildControlTimerLoadingUpdate())
         End Sub
 
         Private Function BuildControlTimerSetting() As AjaxSetting
@@ -210,10 +208,8 @@ Namespace ASP
         End Function
 
         Private Sub BuildControlLogonUpdatedControls(updatedControls As AjaxUpdatedControlsCollection)
-            Dim statusUpdate As AjaxUpdatedControl = BuildControlLogonStatusUpdate()
-            updatedControls.Add(statusUpdate)
-            Dim loadingUpdate As AjaxUpdatedControl = BuildControlLogonLoadingUpdate()
-            updatedControls.Add(loadingUpdate)
+            updatedControls.Add(BuildControlLogonStatusUpdate())
+            updatedControls.Add(BuildControlLogonLoadingUpdate())
         End Sub
 
         Private Function BuildControlLogonSetting() As AjaxSetting
@@ -224,10 +220,8 @@ Namespace ASP
         End Function
 
         Private Sub BuildControlAjaxSettings(settings As AjaxSettingsCollection)
-            Dim timerSetting As AjaxSetting = BuildControlTimerSetting()
-            settings.Add(timerSetting)
-            Dim logonSetting As AjaxSetting = BuildControlLogonSetting()
-            settings.Add(logonSetting)
+            settings.Add(BuildControlTimerSetting())
+            settings.Add(BuildControlLogonSetting())
         End Sub
 
         Private Function BuildControlRadAjaxManager1() As RadAjaxManager
@@ -574,7 +568,7 @@ Namespace ASP
             MyBase.FrameworkInitialize()
             Me.SetStringResourcePointer(stringResource, 0)
             BuildControlTree(Me)
-            AddWrappedFileDependencies(fileDependencies)
+            AddWrappedFileDependencies(wrappedFileDependencies)
             ' Request validation is off for this page (ValidateRequestMode.Disabled): Mono lacks that member, and web.config's requestValidationMode 2.0 leaves it off
         End Sub
 
